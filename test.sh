@@ -8,7 +8,7 @@ source stubs/pty-mono-config.sh
 export MONO_IOMAP=all
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 status=0
-xvfb-run -a -s "-screen 0 1280x1024x24" mono --config "$PTY_MONO_CONFIG" "$runner" \
+xvfb-run -a -s "-screen 0 1280x1024x24" mono --debug --config "$PTY_MONO_CONFIG" "$runner" \
   tests/bin/Debug/net48/WindowsApplication1.Tests.dll -parallel none -noshadow "$@" | tee /tmp/xunit.out || status=$?
 rm -f "$PTY_MONO_CONFIG"
 # The closing line in the plain form: N passed, N failed.

@@ -28,6 +28,8 @@ Public Class Device
     Public ReadOnly CommunicationsSettings(6) As Byte
 
     Public StartCount, FailedRuns, LastResult, LastRunTicks, Runs, SuccessfulRunTicks, SuccessfulRuns As Integer
+    ''' <summary>The sensor of the last Hall test: 0, 1 or 2 for A, B or C.</summary>
+    Public HallSensor As Integer = -1
     ''' <summary>The received firmware image of the last update, from address &amp;H400 on.</summary>
     Public Image As New List(Of Byte)
 
@@ -63,6 +65,11 @@ Public Class Device
             ' The line went away.
         End Try
     End Sub
+
+    ''' <summary>Whether it sends status registers or measurements unasked.</summary>
+    Public Function Streaming() As Boolean
+        Return interval(4) > 0 OrElse interval(5) > 0
+    End Function
 
     Public Sub Shutdown()
         stopping = True
@@ -139,7 +146,10 @@ Public Class Device
                 If running Then EndRun(8)
                 hallTest = False
             Case 2
-                If Not running Then hallTest = True
+                If Not running AndAlso data.Length >= 2 Then
+                    hallTest = True
+                    HallSensor = data(1)
+                End If
             Case 3
                 If running Then EndRun(9)
                 hallTest = False
