@@ -190,7 +190,7 @@ Public Class JobTests
             lines.Add(":" & String.Concat(record.Select(Function(b) b.ToString("X2"))) & checksum.ToString("X2"))
         Next
         lines.Add(":00000001FF")
-        Dim name As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString & ".hex")
+        Dim name As String = Path.Combine(Path.GetTempPath(), "engine-starter-test.hex")
         File.WriteAllLines(name, lines)
         Return name
     End Function
@@ -219,47 +219,41 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub EngineStartingSettingsWriteAndReadBack()
+    Public Sub EngineStartingSettingsWriteAndRead()
         Using rig As New Rig
             rig.Connect()
             Dim f = rig.Form
-            Dim show = Function() New Object() {f.NumericUpDown10.Value, f.NumericUpDown11.Value, f.ComboBox12.SelectedIndex, f.ComboBox13.SelectedIndex,
-                                                f.NumericUpDown14.Value, f.NumericUpDown15.Value, f.CheckBox30.Checked, f.CheckBox31.Checked,
-                                                f.CheckBox32.Checked, f.CheckBox33.Checked, f.ComboBox16.SelectedIndex}
             f.NumericUpDown10.Value = 2.5D : f.NumericUpDown11.Value = 5000 : f.ComboBox12.SelectedIndex = 2 : f.ComboBox13.SelectedIndex = 4
             f.NumericUpDown14.Value = 7 : f.NumericUpDown15.Value = 200 : f.CheckBox30.Checked = True : f.CheckBox33.Checked = True
             f.ComboBox16.SelectedIndex = 1
-            Dim written As Object() = show()
             f.Button8.PerformClick()
             rig.Pump(Function() f.ToolStripStatusLabel1.Text = "Engine starting settings written.")
             Assert.Equal(New Byte() {75, 50, 2, 10, 7, 200, &H90, 1}, rig.Device.StartingSettings)
-            f.NumericUpDown10.Value = 0 : f.NumericUpDown11.Value = 0 : f.ComboBox12.SelectedIndex = 0 : f.ComboBox13.SelectedIndex = 0
-            f.NumericUpDown14.Value = 0 : f.NumericUpDown15.Value = 0 : f.CheckBox30.Checked = False : f.CheckBox33.Checked = False
-            f.ComboBox16.SelectedIndex = 0
+            Array.Copy(New Byte() {90, 255, 4, 8, 9, 10, &H60, 2}, rig.Device.StartingSettings, 8)
             f.Button5.PerformClick()
             rig.Pump(Function() f.ToolStripStatusLabel1.Text = "Engine starting settings read.")
-            Assert.Equal(written, show())
+            Assert.Equal(New Object() {3D, 25500D, 4, 3, 9D, 10D, False, True, True, False, 2},
+                         {f.NumericUpDown10.Value, f.NumericUpDown11.Value, f.ComboBox12.SelectedIndex, f.ComboBox13.SelectedIndex,
+                          f.NumericUpDown14.Value, f.NumericUpDown15.Value, f.CheckBox30.Checked, f.CheckBox31.Checked,
+                          f.CheckBox32.Checked, f.CheckBox33.Checked, f.ComboBox16.SelectedIndex})
         End Using
     End Sub
 
     <Fact>
-    Public Sub CommunicationsSettingsWriteAndReadBack()
+    Public Sub CommunicationsSettingsWriteAndRead()
         Using rig As New Rig
             rig.Connect()
             Dim f = rig.Form
-            Dim show = Function() New Object() {f.ComboBox2.SelectedIndex, f.ComboBox1.SelectedIndex, f.NumericUpDown4.Value,
-                                                f.NumericUpDown3.Value, f.NumericUpDown2.Value, f.NumericUpDown1.Value}
             f.ComboBox2.SelectedIndex = 5 : f.ComboBox1.SelectedIndex = 2
             f.NumericUpDown4.Value = 1 : f.NumericUpDown3.Value = 2 : f.NumericUpDown2.Value = 3 : f.NumericUpDown1.Value = 4
-            Dim written As Object() = show()
             f.Button9.PerformClick()
             rig.Pump(Function() f.ToolStripStatusLabel1.Text = "Communications settings written.")
             Assert.Equal(New Byte() {5, 3, 255, 1, 2, 3, 4}, rig.Device.CommunicationsSettings)
-            f.ComboBox2.SelectedIndex = 0 : f.ComboBox1.SelectedIndex = 0
-            f.NumericUpDown4.Value = 0 : f.NumericUpDown3.Value = 0 : f.NumericUpDown2.Value = 0 : f.NumericUpDown1.Value = 0
+            Array.Copy(New Byte() {6, 7, 255, 9, 8, 7, 6}, rig.Device.CommunicationsSettings, 7)
             f.Button10.PerformClick()
             rig.Pump(Function() f.ToolStripStatusLabel1.Text = "Communications settings read.")
-            Assert.Equal(written, show())
+            Assert.Equal(New Object() {6, 3, 9D, 8D, 7D, 6D}, {f.ComboBox2.SelectedIndex, f.ComboBox1.SelectedIndex, f.NumericUpDown4.Value,
+                                                            f.NumericUpDown3.Value, f.NumericUpDown2.Value, f.NumericUpDown1.Value})
         End Using
     End Sub
 
