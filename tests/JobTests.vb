@@ -126,8 +126,9 @@ Public Class JobTests
         File.Delete(csv)
         Assert.Equal("Time [S],Speed [RPM],PWM duty cycle [%],Current [A],Battery voltage [V],FET temperature [C]", lines(0))
         Assert.Equal("0.000,0,0.0,0,12.5,25", lines(1))
-        Assert.Equal("0.033,0,0.0,0,12.5,25", lines(2))
-        Assert.InRange(lines.Length, 10, 20)
+        Assert.StartsWith("0.033,", lines(2))
+        Assert.True(lines.Length > 10)
+        Assert.All(lines.Skip(1), Sub(line) Assert.EndsWith(",0,0.0,0,12.5,25", line))
     End Sub
 
     <Fact>

@@ -10,11 +10,10 @@ Public Class Chart
     Private Shared ReadOnly Colours As Color() = {Color.RoyalBlue, Color.DarkOrange, Color.ForestGreen, Color.Crimson, Color.MediumPurple, Color.Teal}
 
     Public ReadOnly Property Series As SeriesCollection
-    Public ReadOnly Property ChartAreas As ChartAreaCollection
+    Public ReadOnly Property ChartAreas As New Collection(Of ChartArea)
 
     Public Sub New()
         Series = New SeriesCollection(Me)
-        ChartAreas = New ChartAreaCollection(Me)
         DoubleBuffered = True
         BackColor = Color.White
         ResizeRedraw = True
@@ -146,28 +145,14 @@ Public Class DataPoint
     End Sub
 End Class
 
-Public Class ChartAreaCollection
-    Inherits Collection(Of ChartArea)
-
-    Private ReadOnly owner As Chart
-
-    Friend Sub New(owner As Chart)
-        Me.owner = owner
-    End Sub
-
-    Protected Overrides Sub InsertItem(index As Integer, item As ChartArea)
-        item.Owner = owner
-        MyBase.InsertItem(index, item)
-    End Sub
-End Class
-
 Public Class ChartArea
-    Friend Owner As Chart
     Public ReadOnly Property AxisX As New Axis
 
-    ''' <summary>The axes are worked out from the points at each drawing, so this only redraws.</summary>
+    ''' <summary>
+    ''' The axes are worked out from the points at each drawing, and every change of the points
+    ''' redraws, so there is nothing left to do here.
+    ''' </summary>
     Public Sub RecalculateAxesScale()
-        Owner?.Invalidate()
     End Sub
 End Class
 
