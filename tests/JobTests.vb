@@ -186,7 +186,7 @@ Public Class JobTests
         Dim lines As New List(Of String)
         For address As Integer = 0 To 255 Step 16
             Dim record As Byte() = New Byte() {16, CByte((&H400 + address) >> 8), CByte(address And 255), 0}.Concat(firmware.Skip(address).Take(16)).ToArray
-            Dim checksum As Integer = (256 - record.Sum(Function(b) CInt(b)) And 255) And 255
+            Dim checksum As Integer = (256 - record.Sum(Function(b) CInt(b))) And 255
             If Not valid AndAlso address = 128 Then checksum = (checksum + 1) And 255
             lines.Add(":" & String.Concat(record.Select(Function(b) b.ToString("X2"))) & checksum.ToString("X2"))
         Next

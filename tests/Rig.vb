@@ -46,7 +46,7 @@ Public NotInheritable Class Rig
         devicePort.Open()
     End Sub
 
-    Public Sub StartDevice(device As Device)
+    Private Sub StartDevice(device As Device)
         Me.Device = device
         deviceThread = New Thread(Sub() device.Run(devicePort)) With {.IsBackground = True}
         deviceThread.Start()
