@@ -47,9 +47,12 @@ Partial Public Class Form1
         ComboBox3.Enabled = True
         If SerialPort1.IsOpen Then
             ' Sent while the port is still open, in the same framing as the requests in
-            ' Timer1_Tick but with no data bytes.
+            ' Timer1_Tick but with no data bytes. A line that has failed is closed all the same.
             Dim TxBuf As Byte() = {254, 4, 0, 254, 5, 0}
-            SerialPort1.Write(TxBuf, 0, TxBuf.Length)
+            Try
+                SerialPort1.Write(TxBuf, 0, TxBuf.Length)
+            Catch ex As Exception
+            End Try
             SerialPort1.Close()
         End If
         ToolStripStatusLabel1.Text = message
@@ -202,7 +205,8 @@ Partial Public Class Form1
 
             Dim offset As Integer = rxbuf.Length
             ReDim Preserve rxbuf(offset + numrx - 1)
-            SerialPort1.Read(rxbuf, offset, numrx)
+            numrx = SerialPort1.Read(rxbuf, offset, numrx)
+            ReDim Preserve rxbuf(offset + numrx - 1)
         Catch ex As Exception
             InvalidSerialPort()
             ' The buffer is cleared and an open log closed so a later session starts fresh.
@@ -539,8 +543,7 @@ Partial Public Class Form1
         If Not ParseRxData() Then
             ' No fresh data for a while. Try requesting an update in case an unanticipated packet burst caused another update to be dropped.
             If SerialPort1.IsOpen Then
-                WriteBytes(254, 5, 1, 1)
-                WriteBytes(254, 4, 1, 10)
+                If WriteBytes(254, 5, 1, 1) Then WriteBytes(254, 4, 1, 10)
             End If
         End If
     End Sub

@@ -48,6 +48,14 @@ Public Class JobTests
             Assert.Equal("Not connected.", rig.Form.ToolStripStatusLabel1.Text)
             Assert.False(rig.Form.SerialPort1.IsOpen)
         End Using
+        Using rig As New Rig
+            rig.Connect()
+            rig.Unplug()
+            rig.Pump(Function() rig.Messages.Count > 0)
+            Assert.StartsWith("Communications Error" & vbLf & rig.PortName & " has become invalid", rig.Messages.Single)
+            Assert.Equal("Serial communications error.", rig.Form.ToolStripStatusLabel1.Text)
+            Assert.False(rig.Form.SerialPort1.IsOpen)
+        End Using
     End Sub
 
     <Fact>

@@ -46,6 +46,12 @@ Public NotInheritable Class Rig
         devicePort.Open()
     End Sub
 
+    ''' <summary>Ends the pair as a pulled cable would, while both ends are still open.</summary>
+    Public Sub Unplug()
+        socat.Kill()
+        socat.WaitForExit()
+    End Sub
+
     Private Sub StartDevice(device As Device)
         Me.Device = device
         deviceThread = New Thread(Sub() device.Run(devicePort)) With {.IsBackground = True}
