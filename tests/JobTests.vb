@@ -179,10 +179,10 @@ Public Class JobTests
     ''' <summary>
     ''' Writes an Intel HEX file of 256 bytes at &amp;H400 holding the marker and a description, the
     ''' device's own or another's; valid = False spoils a checksum. The marker and the description's
-    ''' start are read from Form1.2.vb, where Button2_Click looks for them.
+    ''' start are read from Form1.Commands.vb, where Button2_Click looks for them.
     ''' </summary>
     Friend Shared Function HexFile(valid As Boolean, forThisDevice As Boolean, ByRef firmware As Byte()) As String
-        Dim source As String = File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../src/Form1.2.vb"))
+        Dim source As String = File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../src/Form1.Commands.vb"))
         Dim marker As String = Regex.Match(source, "InStr\(fw, ""([^""]+)""").Groups(1).Value
         Dim description As String = If(forThisDevice, Regex.Match(source, "s\.StartsWith\(""([^""]+)""").Groups(1).Value, "Another device")
         firmware = New Byte(255) {}
