@@ -119,7 +119,7 @@ Partial Public Class Form1
                 Try
                     ' Command frames are &HFE, a command code, then a payload length byte,
                     ' followed by that many payload bytes.
-                    Dim buff As Byte() = {&HFE, &H3, &H0}
+                    Dim buff As Byte() = {ConfigCmd.StartByte, ConfigCmd.Reset, &H0}
                     SerialPort1.Write(buff, 0, buff.Length)
                     If XmodemSend(firmware, count) Then
                         ' Controls are re-enabled here only. They stay disabled after an
@@ -146,21 +146,21 @@ Partial Public Class Form1
         Button14.Enabled = False
         Button15.Enabled = False
         Button16.Enabled = False
-        If WriteBytes({&HFE, &H0, &H0}) Then
+        If WriteBytes({ConfigCmd.StartByte, ConfigCmd.Start_Cranking, &H0}) Then
             ToolStripStatusLabel1.Text = "Starting the engine."
         End If
     End Sub
 
     Private Sub Button7_Click(sender As Object, e As EventArgs) Handles Button7.Click
-        If WriteBytes({&HFE, &H1, &H0}) Then
+        If WriteBytes({ConfigCmd.StartByte, ConfigCmd.Stop_Cranking, &H0}) Then
             ToolStripStatusLabel1.Text = "Engine starter de-activated."
         End If
     End Sub
     Private Sub Button3_Click(sender As Object, e As EventArgs) Handles Button3.Click
-        WriteBytes({&HFE, &HA, &H0})
+        WriteBytes({ConfigCmd.StartByte, ConfigCmd.Get_Firmware_Version, &H0})
     End Sub
     Private Sub Button4_Click(sender As Object, e As EventArgs) Handles Button4.Click
-        WriteBytes({&HFE, &H9, &H0})
+        WriteBytes({ConfigCmd.StartByte, ConfigCmd.Get_Serial_Number, &H0})
     End Sub
 
     Private Sub Button12_Click(sender As Object, e As EventArgs) Handles Button12.Click
@@ -190,7 +190,7 @@ Partial Public Class Form1
     End Sub
 
     Private Sub Button5_Click(sender As Object, e As EventArgs) Handles Button5.Click
-        WriteBytes({&HFE, &H7, &H0})
+        WriteBytes({ConfigCmd.StartByte, ConfigCmd.Get_Starting_Parameters, &H0})
     End Sub
 
     Private Sub Button8_Click(sender As Object, e As EventArgs) Handles Button8.Click
@@ -205,7 +205,7 @@ Partial Public Class Form1
         ' and CByte throw OverflowException above 255. A SelectedIndex of -1 also throws in CByte,
         ' except for ComboBox13, where -1 gives 0. For ComboBox13, index 0 sends 2 and index 1
         ' sends 4.
-        WriteBytes({&HFE, 13, 8,
+        WriteBytes({ConfigCmd.StartByte, ConfigCmd.Set_Starting_Parameters, 8,
                      Convert.ToByte(NumericUpDown10.Value * 30D),
                      Convert.ToByte(NumericUpDown11.Value / 100D),
                      CByte(ComboBox12.SelectedIndex), CByte(ComboBox13.SelectedIndex * 2 + 2),
@@ -214,39 +214,39 @@ Partial Public Class Form1
     End Sub
 
     Private Sub Button10_Click(sender As Object, e As EventArgs) Handles Button10.Click
-        WriteBytes({&HFE, &H8, &H0})
+        WriteBytes({ConfigCmd.StartByte, ConfigCmd.Get_Communications_Parameters, &H0})
     End Sub
 
     Private Sub Button9_Click(sender As Object, e As EventArgs) Handles Button9.Click
         ' (1 << index) - 1 builds a mask of the lowest index bits. For example, index 3 gives &H07
         ' and index 0 gives 0.
-        WriteBytes({&HFE, &HE, 7, CByte(ComboBox2.SelectedIndex), CByte((1 << ComboBox1.SelectedIndex) - 1), &HFF,
+        WriteBytes({ConfigCmd.StartByte, ConfigCmd.Set_Communications_Parameters, 7, CByte(ComboBox2.SelectedIndex), CByte((1 << ComboBox1.SelectedIndex) - 1), &HFF,
                      Convert.ToByte(NumericUpDown4.Value), Convert.ToByte(NumericUpDown3.Value),
                      Convert.ToByte(NumericUpDown2.Value), Convert.ToByte(NumericUpDown1.Value)})
     End Sub
 
     Private Sub Button11_Click(sender As Object, e As EventArgs) Handles Button11.Click
-        WriteBytes({&HFE, &H6, &H0})
+        WriteBytes({ConfigCmd.StartByte, ConfigCmd.Get_Statistics, &H0})
     End Sub
 
     Private Sub Button13_Click(sender As Object, e As EventArgs) Handles Button13.Click
-        WriteBytes({&HFE, &HC, &H0})
+        WriteBytes({ConfigCmd.StartByte, ConfigCmd.Clear_Statistics, &H0})
     End Sub
     Private Sub Button14_Click(sender As Object, e As EventArgs) Handles Button14.Click
         ' The last payload byte selects the Hall sensor: 0 is A, 1 is B, 2 is C.
-        If WriteBytes({&HFE, &H2, &H2, &H19, &H0}) Then
+        If WriteBytes({ConfigCmd.StartByte, ConfigCmd.Align, &H2, &H19, &H0}) Then
             ToolStripStatusLabel1.Text = "Check that Hall A LED is on.  Click stop to end test."
         End If
     End Sub
 
     Private Sub Button15_Click(sender As Object, e As EventArgs) Handles Button15.Click
-        If WriteBytes({&HFE, &H2, &H2, &H19, &H1}) Then
+        If WriteBytes({ConfigCmd.StartByte, ConfigCmd.Align, &H2, &H19, &H1}) Then
             ToolStripStatusLabel1.Text = "Check that Hall B LED is on.  Click stop to end test."
         End If
     End Sub
 
     Private Sub Button16_Click(sender As Object, e As EventArgs) Handles Button16.Click
-        If WriteBytes({&HFE, &H2, &H2, &H19, &H2}) Then
+        If WriteBytes({ConfigCmd.StartByte, ConfigCmd.Align, &H2, &H19, &H2}) Then
             ToolStripStatusLabel1.Text = "Check that Hall C LED is on.  Click stop to end test."
         End If
     End Sub

@@ -48,7 +48,7 @@ Partial Public Class Form1
         If SerialPort1.IsOpen Then
             ' Sent while the port is still open, in the same framing as the requests in
             ' Timer1_Tick but with no data bytes. A line that has failed is closed all the same.
-            Dim TxBuf As Byte() = {254, 4, 0, 254, 5, 0}
+            Dim TxBuf As Byte() = {ConfigCmd.StartByte, ConfigCmd.Get_Status_Registers, 0, ConfigCmd.StartByte, ConfigCmd.Get_Measurements, 0}
             Try
                 SerialPort1.Write(TxBuf, 0, TxBuf.Length)
             Catch ex As Exception
@@ -89,12 +89,12 @@ Partial Public Class Form1
         Try
             SerialPort1.PortName = ComboBox3.SelectedItem.ToString
             SerialPort1.Open()
-            Dim TxBuf As Byte() = {254, 3, 0}
+            Dim TxBuf As Byte() = {ConfigCmd.StartByte, ConfigCmd.Reset, 0}
             SerialPort1.Write(TxBuf, 0, TxBuf.Length)
 
             Dim time As Date = Now
-            ' Bytes other than 67 are consumed and dropped while waiting, for 1.5 s at most.
-            Do While ((SerialPort1.BytesToRead <= 0) OrElse (SerialPort1.ReadByte <> 67))
+            ' Bytes other than Xmodem.C are consumed and dropped while waiting, for 1.5 s at most.
+            Do While ((SerialPort1.BytesToRead <= 0) OrElse (SerialPort1.ReadByte <> Xmodem.C))
                 If ((Now).Subtract(time) > TimeSpan.FromMilliseconds(1500)) Then
                     MessageBox.Show("Could not establish connection with Engine Starter." & vbCrLf & vbCrLf & "Make sure that an Engine Starter is connected to " & SerialPort1.PortName & ", and that it is turned on.", "Communications Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     CloseSerialPort("Not connected.")
@@ -103,7 +103,7 @@ Partial Public Class Form1
             Loop
 
             ' Only the one byte is sent, the same end byte XmodemSend sends after its last block.
-            TxBuf(0) = 4
+            TxBuf(0) = Xmodem.EOT
             SerialPort1.Write(TxBuf, 0, 1)
             ComboBox3.Enabled = False
             Button1.Enabled = False
@@ -112,8 +112,8 @@ Partial Public Class Form1
             GroupBox8.Enabled = True
             ToolStripStatusLabel1.Text = "Connected on " & SerialPort1.PortName & "."
 
-            TxBuf(0) = 254
-            TxBuf(1) = 4
+            TxBuf(0) = ConfigCmd.StartByte
+            TxBuf(1) = ConfigCmd.Get_Status_Registers
             TxBuf(2) = 0
             SerialPort1.Write(TxBuf, 0, 3)
 
@@ -230,7 +230,7 @@ Partial Public Class Form1
         Dim Voltage As Double = 0
         Dim FETTemp As Integer = 0
         Do
-            If rxbuf(idx) = 254 Then
+            If rxbuf(idx) = ConfigCmd.StartByte Then
                 ' Need a byte with bit#7 set for the packet number, then an optional data length indicator
                 If (rxbufrem < 3) Then Exit Do
                 Dim datalen As Integer = rxbuf(idx + 2)
@@ -246,7 +246,7 @@ Partial Public Class Form1
                     idx = idx + 1
                 Else
                     Select Case RxCommand And &H7F
-                        Case 4
+                        Case ConfigCmd.Get_Status_Registers
                             ' Receive supply and I/O judgement
                             If datalen >= 4 Then
                                 Dim sioj As Byte() = {rxbuf(idx + 3), rxbuf(idx + 4), rxbuf(idx + 5), rxbuf(idx + 6)}
@@ -278,7 +278,7 @@ Partial Public Class Form1
                                     c += 1
                                 Next
                             End If
-                        Case 5
+                        Case ConfigCmd.Get_Measurements
                             ' Status update
                             If datalen >= 7 Then
                                 ' Little-endian 16-bit values. Duty is in tenths, e.g. 0xF4, 0x01
@@ -300,7 +300,7 @@ Partial Public Class Form1
                                 Label36.Text = FETTemp.ToString("0") & " °C"
                                 ChartEnabled = True
                             End If
-                        Case 10
+                        Case ConfigCmd.Get_Firmware_Version
                             ' Firmware version
                             If datalen >= 2 Then
                                 ' High byte is the major number, low byte a two-digit minor, e.g.
@@ -309,7 +309,7 @@ Partial Public Class Form1
                             Else
                                 ToolStripStatusLabel1.Text = "Error reading firmware version."
                             End If
-                        Case 9, 15
+                        Case ConfigCmd.Get_Serial_Number, ConfigCmd.Set_Serial_Number
                             ' Serial number
                             If datalen >= 2 Then
                                 ' Little-endian, e.g. 0x39, 0x30 gives 12345.
@@ -318,7 +318,7 @@ Partial Public Class Form1
                             Else
                                 ToolStripStatusLabel1.Text = "Error reading serial number."
                             End If
-                        Case 6, 12
+                        Case ConfigCmd.Get_Statistics, ConfigCmd.Clear_Statistics
                             ' Statistics
                             If datalen >= 14 Then
                                 Dim SPC As Integer = rxbuf(idx + 4) * 256 + rxbuf(idx + 3)
@@ -382,7 +382,7 @@ Partial Public Class Form1
                             Else
                                 ToolStripStatusLabel1.Text = "Error reading statistics."
                             End If
-                        Case 7
+                        Case ConfigCmd.Get_Starting_Parameters
                             ' Engine starting settings
                             If datalen >= 8 Then
                                 RangeCheckNumericUpDown(CDec(rxbuf(idx + 3)) / 30, NumericUpDown10)
@@ -403,7 +403,7 @@ Partial Public Class Form1
                             Else
                                 ToolStripStatusLabel1.Text = "Error reading engine starting settings."
                             End If
-                        Case 8
+                        Case ConfigCmd.Get_Communications_Parameters
                             ' Communications settings
                             If datalen >= 7 Then
                                 ComboBox2.SelectedIndex = rxbuf(idx + 3) And 7
@@ -427,14 +427,14 @@ Partial Public Class Form1
                             Else
                                 ToolStripStatusLabel1.Text = "Error reading CAN settings."
                             End If
-                        Case 13
+                        Case ConfigCmd.Set_Starting_Parameters
                             ' Write engine starter settings ACK
                             If datalen >= 8 Then
                                 ToolStripStatusLabel1.Text = "Engine starting settings written."
                             Else
                                 ToolStripStatusLabel1.Text = "Engine starting settings NOT written."
                             End If
-                        Case 14
+                        Case ConfigCmd.Set_Communications_Parameters
                             ' Write general settings ACK
                             If datalen >= 7 Then
                                 ToolStripStatusLabel1.Text = "Communications settings written."
@@ -543,7 +543,7 @@ Partial Public Class Form1
         If Not ParseRxData() Then
             ' No fresh data for a while. Try requesting an update in case an unanticipated packet burst caused another update to be dropped.
             If SerialPort1.IsOpen Then
-                If WriteBytes(254, 5, 1, 1) Then WriteBytes(254, 4, 1, 10)
+                If WriteBytes(ConfigCmd.StartByte, ConfigCmd.Get_Measurements, 1, 1) Then WriteBytes(ConfigCmd.StartByte, ConfigCmd.Get_Status_Registers, 1, 10)
             End If
         End If
     End Sub
@@ -555,12 +555,12 @@ Partial Public Class Form1
                 MessageBox.Show("Could not establish connection with Engine Starter." & vbCrLf & vbCrLf & "Make sure that an Engine Starter is connected to " & SerialPort1.PortName & ", and that it is turned on.", "Communications Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Return False
             End If
-        Loop While (SerialPort1.BytesToRead <= 0 OrElse SerialPort1.ReadByte() <> 67)
+        Loop While (SerialPort1.BytesToRead <= 0 OrElse SerialPort1.ReadByte() <> Xmodem.C)
 
         ' Sending starts at address 0x400; Data below that is never sent.
         Dim A As Integer = &H400, R, B As Integer
         Dim Block(0 To 132) As Byte
-        Block(0) = 1
+        Block(0) = Xmodem.SOH
         Block(1) = 0
         Do
             ' Value reaches (LastAddress >> 7) + 1, so the bar's Maximum must be at least that or
@@ -614,11 +614,11 @@ Partial Public Class Form1
                         Return False
                     End If
                 Loop While SerialPort1.BytesToRead <= 0
-            Loop While SerialPort1.ReadByte <> 6
+            Loop While SerialPort1.ReadByte <> Xmodem.ACK
         Loop While A <= LastAddress
 
         ' EOT reuses Block's first byte and gets two tries.
-        Block(0) = 4
+        Block(0) = Xmodem.EOT
         R = 0
         Do
             R = R + 1
@@ -635,7 +635,7 @@ Partial Public Class Form1
                     Return False
                 End If
             Loop While SerialPort1.BytesToRead <= 0
-        Loop While SerialPort1.ReadByte <> 6
+        Loop While SerialPort1.ReadByte <> Xmodem.ACK
 
         Return True
     End Function
