@@ -45,23 +45,23 @@ Partial Public Class Form1
         If OpenFileDialog1.ShowDialog() = DialogResult.OK Then
             ' The buffer spans the full 16-bit address range of a HEX data record. Bytes not
             ' written stay zero, so the text search below finds a NUL after the signature.
-            Dim firmware(&H10000 - 1) As Byte, count As Integer = 0, fw As String
+            Dim firmware(&H10000 - 1) As Byte, address As Integer = 0, fw As String
             Dim match As Integer, stop_match As Integer
             Dim s As String
 
             Try
                 Dim alllines() As String = System.IO.File.ReadAllLines(OpenFileDialog1.FileName)
-                Dim StringLen As Integer, ss As Integer, bytecount As Byte
+                Dim recordSum As Integer, ss As Integer, bytecount As Byte
                 For Each s In alllines
-                    StringLen = 0
+                    recordSum = 0
                     ' Sums every byte of the record after the leading ':'. A blank line sums to
                     ' zero, passes the check, and matches no record type, so it is skipped.
                     For ss = 2 To s.Length Step 2
-                        StringLen += CInt("&H" & Mid(s, ss, 2))
+                        recordSum += CInt("&H" & Mid(s, ss, 2))
                     Next
                     ' The record bytes, including the trailing checksum byte, must add up to a
                     ' multiple of 256.
-                    If (StringLen And &HFF) <> 0 Then
+                    If (recordSum And &HFF) <> 0 Then
                         MessageBox.Show("Hex file corrupt.", "File Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         Return
                     End If
@@ -71,19 +71,18 @@ Partial Public Class Form1
                         Exit For
                     ElseIf Mid(s, 8, 2) = "00" Then
                         bytecount = CByte("&H" & Mid(s, 2, 2))
-                        count = CInt("&H" & Mid(s, 4, 4))
+                        address = CInt("&H" & Mid(s, 4, 4))
                         For ss = 1 To bytecount
                             ' Data starts at character 10, after ':', the 2-digit count, the
                             ' 4-digit address and the 2-digit type. For example, ss = 1 reads
                             ' characters 10 and 11.
-                            firmware(count) = CByte("&H" & Mid(s, 2 * ss + 8, 2))
-                            count += 1
+                            firmware(address) = CByte("&H" & Mid(s, 2 * ss + 8, 2))
+                            address += 1
                         Next
                     End If
                 Next
-                ' After the loop, count is the address of the last byte of the final data record,
-                ' not the number of bytes loaded.
-                count -= 1
+                ' After the loop, address is that of the last byte of the final data record.
+                address -= 1
             Catch exi As InvalidCastException
                 MessageBox.Show("Invalid file format.", "File Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Return
@@ -113,7 +112,7 @@ Partial Public Class Form1
                 ToolStripProgressBar1.Value = 0
                 ' One progress step per 128 bytes. For example, a last byte at &H3FFF gives
                 ' (&H3FFF >> 7) + 1 = 128 steps.
-                ToolStripProgressBar1.Maximum = (count >> 7) + 1
+                ToolStripProgressBar1.Maximum = (address >> 7) + 1
                 ToolStripProgressBar1.Visible = True
                 SetUIEnables(False)
                 Try
@@ -121,7 +120,7 @@ Partial Public Class Form1
                     ' followed by that many payload bytes.
                     Dim buff As Byte() = {ConfigCmd.StartByte, ConfigCmd.Reset, &H0}
                     SerialPort1.Write(buff, 0, buff.Length)
-                    If XmodemSend(firmware, count) Then
+                    If XmodemSend(firmware, address) Then
                         ' Controls are re-enabled here only. They stay disabled after an
                         ' unsuccessful transfer or an exception.
                         SetUIEnables(True)
