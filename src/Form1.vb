@@ -558,31 +558,31 @@ Partial Public Class Form1
         Loop While (SerialPort1.BytesToRead <= 0 OrElse SerialPort1.ReadByte() <> Xmodem.C)
 
         ' Sending starts at address 0x400; Data below that is never sent.
-        Dim A As Integer = &H400, R, B As Integer
+        Dim Address As Integer = &H400, Tries, Crc As Integer
         Dim Block(0 To 132) As Byte
         Block(0) = Xmodem.SOH
         Block(1) = 0
         Do
             ' Value reaches (LastAddress >> 7) + 1, so the bar's Maximum must be at least that or
             ' the setter throws; the first block shows 9.
-            ToolStripProgressBar1.Value = (A >> 7) + 1
+            ToolStripProgressBar1.Value = (Address >> 7) + 1
 
             ' Assemble packet preamble
-            B = 0
+            Crc = 0
             For C As Integer = 3 To 2 + &H80
                 ' Whole 128-byte blocks are read, so Data must reach the end of the block holding
                 ' LastAddress, e.g. LastAddress 0x47F needs 0x480 bytes.
-                Block(C) = Data(A)
-                A += 1
+                Block(C) = Data(Address)
+                Address += 1
                 ' CRC-16 with polynomial 0x1021 and start value 0, the CRC form of Xmodem; the
-                ' mask keeps B to 16 bits.
-                B = B Xor (CInt(Block(C)) << 8)
+                ' mask keeps Crc to 16 bits.
+                Crc = Crc Xor (CInt(Block(C)) << 8)
                 For D As Byte = 0 To 7
-                    If B And &H8000 Then
-                        B = (B << 1) Xor &H1021
-                        B = B And &HFFFF
+                    If Crc And &H8000 Then
+                        Crc = (Crc << 1) Xor &H1021
+                        Crc = Crc And &HFFFF
                     Else
-                        B <<= 1
+                        Crc <<= 1
                     End If
                 Next
             Next
@@ -595,12 +595,12 @@ Partial Public Class Form1
             Block(2) = CByte(Not Block(1))
 
             ' Finish up and xmit packet
-            Block(&H83) = CByte(B >> 8 And &HFF)
-            Block(&H84) = CByte(B And &HFF)
-            R = 0
+            Block(&H83) = CByte(Crc >> 8 And &HFF)
+            Block(&H84) = CByte(Crc And &HFF)
+            Tries = 0
             Do
-                R = R + 1
-                If R > 10 Then
+                Tries = Tries + 1
+                If Tries > 10 Then
                     MessageBox.Show("Xmodem block retransmission limit exceeded." & vbCrLf & vbCrLf & "Firmware update aborted.", "Communications Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Return False
                 End If
@@ -615,14 +615,14 @@ Partial Public Class Form1
                     End If
                 Loop While SerialPort1.BytesToRead <= 0
             Loop While SerialPort1.ReadByte <> Xmodem.ACK
-        Loop While A <= LastAddress
+        Loop While Address <= LastAddress
 
         ' EOT reuses Block's first byte and gets two tries.
         Block(0) = Xmodem.EOT
-        R = 0
+        Tries = 0
         Do
-            R = R + 1
-            If R > 2 Then
+            Tries = Tries + 1
+            If Tries > 2 Then
                 MessageBox.Show("Xmodem EOT retransmission limit exceeded." & vbCrLf & vbCrLf & "Firmware update aborted.", "Communications Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Return False
             End If
