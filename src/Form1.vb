@@ -95,7 +95,7 @@ Partial Public Class Form1
             Dim time As Date = Now
             ' Bytes other than Xmodem.C are consumed and dropped while waiting, for 1.5 s at most.
             Do While ((SerialPort1.BytesToRead <= 0) OrElse (SerialPort1.ReadByte <> Xmodem.C))
-                If ((Now).Subtract(time) > TimeSpan.FromMilliseconds(1500)) Then
+                If (Now.Subtract(time) > TimeSpan.FromMilliseconds(1500)) Then
                     MessageBox.Show("Could not establish connection with Engine Starter." & vbCrLf & vbCrLf & "Make sure that an Engine Starter is connected to " & SerialPort1.PortName & ", and that it is turned on.", "Communications Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     CloseSerialPort("Not connected.")
                     Exit Sub
@@ -121,7 +121,7 @@ Partial Public Class Form1
             ' Any parsed packet within 500 ms counts as an answer. Without one the port stays open
             ' and Close stays offered, but the controls enabled by SetUIEnables stay off.
             Do While Not ParseRxData()
-                If ((Now).Subtract(time) > TimeSpan.FromMilliseconds(500)) Then
+                If (Now.Subtract(time) > TimeSpan.FromMilliseconds(500)) Then
                     MessageBox.Show("Application code not running." & vbCrLf & vbCrLf & "Please update the firmware.", "Firmware Error", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Exit Sub
                 End If
@@ -551,7 +551,7 @@ Partial Public Class Form1
     Private Function XmodemSend(Data() As Byte, LastAddress As Integer) As Boolean
         Dim time As Date = Now
         Do
-            If ((Now).Subtract(time) > TimeSpan.FromMilliseconds(1500)) Then
+            If (Now.Subtract(time) > TimeSpan.FromMilliseconds(1500)) Then
                 MessageBox.Show("Could not establish connection with Engine Starter." & vbCrLf & vbCrLf & "Make sure that an Engine Starter is connected to " & SerialPort1.PortName & ", and that it is turned on.", "Communications Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Return False
             End If
@@ -592,7 +592,7 @@ Partial Public Class Form1
             Else
                 Block(1) += 1
             End If
-            Block(2) = CByte(Not Block(1))
+            Block(2) = Not Block(1)
 
             ' Finish up and xmit packet
             Block(&H83) = CByte(Crc >> 8 And &HFF)
@@ -609,7 +609,7 @@ Partial Public Class Form1
                 SerialPort1.Write(Block, 0, 133)
                 time = Now
                 Do
-                    If ((Now).Subtract(time) > TimeSpan.FromMilliseconds(100)) Then
+                    If (Now.Subtract(time) > TimeSpan.FromMilliseconds(100)) Then
                         MessageBox.Show("Xmodem block acknowledge not received." & vbCrLf & vbCrLf & "Firmware update aborted.", "Communications Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         Return False
                     End If
@@ -630,7 +630,7 @@ Partial Public Class Form1
             SerialPort1.Write(Block, 0, 1)
             time = Now
             Do
-                If ((Now).Subtract(time) > TimeSpan.FromMilliseconds(100)) Then
+                If (Now.Subtract(time) > TimeSpan.FromMilliseconds(100)) Then
                     MessageBox.Show("Xmodem EOT acknowledge not received." & vbCrLf & vbCrLf & "Firmware update aborted.", "Communications Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Return False
                 End If
